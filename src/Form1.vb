@@ -32,7 +32,7 @@ Public Class Form1
         End Try
         Try
             Dim wc As System.Net.WebClient = New Net.WebClient
-            Dim res As String = wc.DownloadString("https://www.checksums.example/Zusi/3/MD5/")
+            Dim res As String = wc.DownloadString(My.Settings.Md5Url)
             Dim entries As String() = res.Split(New String() {"href="""}, StringSplitOptions.None)
             Dim files As New List(Of String)
             Dim e As String
@@ -81,7 +81,7 @@ Public Class Form1
             ' IndexOf finds the first file holding the highest number, so on a tie the earlier
             ' link in the listing wins.
             Dim md5Name As String = nummern(nummern_numbers.IndexOf(nummern_sorted(nummern_sorted.Count - 1)))
-            txtDatenMd5.Text = "https://www.checksums.example/Zusi/3/MD5/" & md5Name
+            txtDatenMd5.Text = My.Settings.Md5Url & md5Name
         Catch ex As Exception
             'nichts
         End Try

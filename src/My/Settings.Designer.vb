@@ -39,6 +39,15 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://www.checksums.example/Zusi/3/MD5/")>  _
+        Public ReadOnly Property Md5Url() As String
+            Get
+                Return CType(Me("Md5Url"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
