@@ -193,6 +193,7 @@ Public Class Form1
                 End Try
             Catch ex As Exception
                 MessageBox.Show("Fehler beim Downloaden der Datei: " + ex.ToString, "Fehler beim Downloaden der Datei", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Return
             End Try
         End If
 
