@@ -108,9 +108,10 @@ Public Class Form1
         si.CreateNoWindow = True
         Dim p As Process
         p = System.Diagnostics.Process.Start(si)
-        ' Disabled because DoEvents below can process a second click, which would replace errs,
-        ' outs, textBuffer and prc while the readers still use them.
+        ' Both buttons are disabled because DoEvents below can process a click on either, which
+        ' would replace errs, outs, textBuffer and prc while the readers still use them.
         btnStick.Enabled = False
+        btnDaten.Enabled = False
         errs = New Text.StringBuilder()
         outs = New List(Of String)
         textBuffer = New Text.StringBuilder()
@@ -135,6 +136,7 @@ Public Class Form1
             Application.DoEvents()
         End While
         btnStick.Enabled = True
+        btnDaten.Enabled = True
         ' Any stderr text counts as failure, even if a checksum line was also printed.
         If errs.Length > 0 Then
             MessageBox.Show(errs.ToString, "Fehler beim ermitteln der Checksumme", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -219,6 +221,7 @@ Public Class Form1
         Dim p As Process
         p = System.Diagnostics.Process.Start(si)
         btnDaten.Enabled = False
+        btnStick.Enabled = False
         errs = New Text.StringBuilder()
         outs = New List(Of String)
         textBuffer = New Text.StringBuilder()
@@ -239,6 +242,7 @@ Public Class Form1
             Application.DoEvents()
         End While
         btnDaten.Enabled = True
+        btnStick.Enabled = True
         If errs.Length > 0 Then
             MessageBox.Show(errs.ToString, "Fehler beim ermitteln der Checksumme", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return

@@ -23,7 +23,15 @@ Public Class Form1Tests
         File.WriteAllText(setup, "not the setup")
         Using form As Global.ZusiChecker.Form1 = Harness.StartMainForm()
             form.txtStick.Text = setup
+            ' The data check is clicked while the stick check runs.
+            Dim click As New Windows.Forms.Timer With {.Interval = 1}
+            AddHandler click.Tick, Sub()
+                                       click.Stop()
+                                       form.btnDaten.PerformClick()
+                                   End Sub
+            click.Start()
             Dim dialog As String = Assert.Single(Harness.Press(form.btnStick))
+            click.Dispose()
             Assert.StartsWith("Stick beschädigt: ", dialog)
             Assert.Contains("Ist: 73c899c120f11d87bcbead12a13c2410 Erwartet: fb170dee74ce8fd2dc9865317b1f1c68", dialog)
             Assert.Contains("Checksum: 73c899c120f11d87bcbead12a13c2410", form.txtOut.Text)
