@@ -102,6 +102,11 @@ Public Class Form1
         ' Quotes are stripped and the path is then wrapped in quotes, so a path with spaces stays
         ' one argument.
         Dim si As New ProcessStartInfo(pname, String.Format("""{0}""", txtStick.Text.Replace("""", "")))
+        If pname = "FileCheck.dll" Then
+            ' A dll can't be started by itself; the dotnet host runs it.
+            si.FileName = "dotnet"
+            si.Arguments = pname & " " & si.Arguments
+        End If
         si.UseShellExecute = False
         si.RedirectStandardError = True
         si.RedirectStandardOutput = True
@@ -214,6 +219,11 @@ Public Class Form1
         End If
 
         Dim si As New ProcessStartInfo(pname, String.Format("-v ""{0}"" ""{1}""", dirname, chksumfile.Replace("""", "")))
+        If pname = "FileCheck.dll" Then
+            ' A dll can't be started by itself; the dotnet host runs it.
+            si.FileName = "dotnet"
+            si.Arguments = pname & " " & si.Arguments
+        End If
         si.UseShellExecute = False
         si.RedirectStandardError = True
         si.RedirectStandardOutput = True

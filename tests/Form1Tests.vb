@@ -41,6 +41,11 @@ Public Class Form1Tests
             dialog = Assert.Single(Harness.Press(form.btnStick))
             Assert.NotEqual("", form.txtOut.Text.Trim)
             Assert.Equal("Fehler beim ermitteln der Checksumme: " & form.txtOut.Text.Trim, dialog)
+
+            ' Where the tool is there only as a dll, the check still answers.
+            Environment.CurrentDirectory = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "dll")
+            form.txtStick.Text = setup
+            Assert.StartsWith("Stick beschädigt: ", Assert.Single(Harness.Press(form.btnStick)))
         End Using
     End Sub
 
