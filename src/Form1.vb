@@ -11,13 +11,18 @@ Public Class Form1
             ' Every ready drive is searched, so if several drives hold the setup file, the last
             ' one found wins.
             For Each di In DriveInfo.GetDrives
-                If di.IsReady Then
-                    If di.RootDirectory.GetDirectories("Vollversion").Length > 0 Then
-                        If di.RootDirectory.GetFiles("Vollversion\Setup_Zusi3_Hobby_2015-09-14.exe").Length > 0 Then
-                            txtStick.Text = di.RootDirectory.GetFiles("Vollversion\Setup_Zusi3_Hobby_2015-09-14.exe")(0).FullName
+                ' A drive whose root can't be listed is skipped, and the search goes on.
+                Try
+                    If di.IsReady Then
+                        If di.RootDirectory.GetDirectories("Vollversion").Length > 0 Then
+                            If di.RootDirectory.GetFiles("Vollversion\Setup_Zusi3_Hobby_2015-09-14.exe").Length > 0 Then
+                                txtStick.Text = di.RootDirectory.GetFiles("Vollversion\Setup_Zusi3_Hobby_2015-09-14.exe")(0).FullName
+                            End If
                         End If
                     End If
-                End If
+                Catch ex As Exception
+                    'nichts
+                End Try
             Next
         Catch ex As Exception
             'nichts
@@ -90,6 +95,8 @@ Public Class Form1
     Dim errs As Text.StringBuilder
     Dim outs As List(Of String)
     Dim textBuffer As Text.StringBuilder
+    ' Guards textBuffer, which both reader threads append to while the UI thread empties it.
+    Dim textLock As New Object
     Private Sub btnStick_Click(sender As Object, e As EventArgs) Handles btnStick.Click
         Dim pname As String = "FileCheck.exe"
         ' The exe is preferred. The dll is used only when the exe is missing from the working
@@ -128,10 +135,12 @@ Public Class Form1
         Dim eet As New Threading.Thread(AddressOf functEE)
         eet.Start()
         While True
-            If textBuffer.Length > 0 Then
-                txtOut.Text = txtOut.Text & textBuffer.ToString
-            End If
-            textBuffer = New Text.StringBuilder
+            SyncLock textLock
+                If textBuffer.Length > 0 Then
+                    txtOut.Text = txtOut.Text & textBuffer.ToString
+                End If
+                textBuffer = New Text.StringBuilder
+            End SyncLock
             ' Leaves only after the process has exited and both readers have drained their
             ' streams, so errs and outs are complete when checked below.
             If (p.HasExited AndAlso Not aet.IsAlive AndAlso Not eet.IsAlive) Then
@@ -142,6 +151,7 @@ Public Class Form1
         End While
         btnStick.Enabled = True
         btnDaten.Enabled = True
+        p.Dispose()
         ' Any stderr text counts as failure, even if a checksum line was also printed.
         If errs.Length > 0 Then
             MessageBox.Show(errs.ToString, "Fehler beim ermitteln der Checksumme", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -168,16 +178,20 @@ Public Class Form1
         While (Not prc.StandardError.EndOfStream)
             Dim line As String = prc.StandardError.ReadLine
             errs.Append(line)
-            textBuffer.Append(line)
-            textBuffer.Append(Environment.NewLine)
+            SyncLock textLock
+                textBuffer.Append(line)
+                textBuffer.Append(Environment.NewLine)
+            End SyncLock
         End While
     End Sub
     Private Sub functEE()
         While (Not prc.StandardOutput.EndOfStream)
             Dim line As String = prc.StandardOutput.ReadLine
             outs.Add(line)
-            textBuffer.Append(line)
-            textBuffer.Append(Environment.NewLine)
+            SyncLock textLock
+                textBuffer.Append(line)
+                textBuffer.Append(Environment.NewLine)
+            End SyncLock
         End While
     End Sub
     Private Sub btnDaten_Click(sender As Object, e As EventArgs) Handles btnDaten.Click
@@ -192,14 +206,17 @@ Public Class Form1
             Try
                 Dim wc As System.Net.WebClient = New Net.WebClient
                 wc.DownloadFile(downloadUri, chksumfile)
+                Dim downloaded As String = chksumfile
                 ' If unzipping fails, the downloaded file is used as it is.
                 Try
                     chksumfile = TryUnzip(chksumfile)
+                    File.Delete(downloaded)
                 Catch ex As Exception
                     'Nothing
                 End Try
             Catch ex As Exception
                 MessageBox.Show("Fehler beim Downloaden der Datei: " + ex.ToString, "Fehler beim Downloaden der Datei", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                File.Delete(chksumfile)
                 Return
             End Try
         End If
@@ -241,10 +258,12 @@ Public Class Form1
         Dim eet As New Threading.Thread(AddressOf functEE)
         eet.Start()
         While True
-            If textBuffer.Length > 0 Then
-                txtOut.Text = txtOut.Text & textBuffer.ToString
-            End If
-            textBuffer = New Text.StringBuilder
+            SyncLock textLock
+                If textBuffer.Length > 0 Then
+                    txtOut.Text = txtOut.Text & textBuffer.ToString
+                End If
+                textBuffer = New Text.StringBuilder
+            End SyncLock
             If (p.HasExited AndAlso Not aet.IsAlive AndAlso Not eet.IsAlive) Then
                 Exit While
             End If
@@ -253,6 +272,11 @@ Public Class Form1
         End While
         btnDaten.Enabled = True
         btnStick.Enabled = True
+        p.Dispose()
+        ' The list was a temp file of its own when it was downloaded.
+        If downloadUri IsNot Nothing Then
+            File.Delete(chksumfile)
+        End If
         If errs.Length > 0 Then
             MessageBox.Show(errs.ToString, "Fehler beim ermitteln der Checksumme", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return
@@ -283,21 +307,22 @@ Public Class Form1
     ''' exception thrown here makes the caller keep the downloaded file unchanged.
     ''' </summary>
     Private Function TryUnzip(filename As String)
-        Dim zip As Ionic.Zip.ZipFile = New Ionic.Zip.ZipFile(filename)
-        If zip.Count > 1 Then
-            Throw New IOException("Kann ZIP-Datei nicht zurdnen: Zu viele Einträge")
-        End If
-        If zip.Count < 1 Then
-            Throw New IOException("Kann ZIP-Datei nicht zurdnen: Kann keine Dateien erkannt")
-        End If
-        Dim itr As IEnumerator(Of Ionic.Zip.ZipEntry) = zip.Entries.GetEnumerator
-        itr.MoveNext()
-        Dim entry As Ionic.Zip.ZipEntry = itr.Current
-        Dim newfilename As String = System.IO.Path.GetTempFileName()
-        Dim outstream As FileStream = File.OpenWrite(newfilename)
-        entry.Extract(outstream)
-        outstream.Close()
-        Return newfilename
+        Using zip As Ionic.Zip.ZipFile = New Ionic.Zip.ZipFile(filename)
+            If zip.Count > 1 Then
+                Throw New IOException("Kann ZIP-Datei nicht zurdnen: Zu viele Einträge")
+            End If
+            If zip.Count < 1 Then
+                Throw New IOException("Kann ZIP-Datei nicht zurdnen: Kann keine Dateien erkannt")
+            End If
+            Dim itr As IEnumerator(Of Ionic.Zip.ZipEntry) = zip.Entries.GetEnumerator
+            itr.MoveNext()
+            Dim entry As Ionic.Zip.ZipEntry = itr.Current
+            Dim newfilename As String = System.IO.Path.GetTempFileName()
+            Dim outstream As FileStream = File.OpenWrite(newfilename)
+            entry.Extract(outstream)
+            outstream.Close()
+            Return newfilename
+        End Using
     End Function
 
 End Class
