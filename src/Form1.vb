@@ -130,10 +130,10 @@ Public Class Form1
         prc = p
         ' Each redirected stream gets its own reader thread, so a full pipe on one stream cannot
         ' block the tool while the other is being read.
-        Dim aet As New Threading.Thread(AddressOf functAE)
-        aet.Start()
-        Dim eet As New Threading.Thread(AddressOf functEE)
-        eet.Start()
+        Dim errorReader As New Threading.Thread(AddressOf ReadStandardError)
+        errorReader.Start()
+        Dim outputReader As New Threading.Thread(AddressOf ReadStandardOutput)
+        outputReader.Start()
         While True
             SyncLock textLock
                 If textBuffer.Length > 0 Then
@@ -143,7 +143,7 @@ Public Class Form1
             End SyncLock
             ' Leaves only after the process has exited and both readers have drained their
             ' streams, so errs and outs are complete when checked below.
-            If (p.HasExited AndAlso Not aet.IsAlive AndAlso Not eet.IsAlive) Then
+            If (p.HasExited AndAlso Not errorReader.IsAlive AndAlso Not outputReader.IsAlive) Then
                 Exit While
             End If
             Threading.Thread.Sleep(200)
@@ -174,7 +174,7 @@ Public Class Form1
         MessageBox.Show("Die Programmausgabe hatte nicht das erwartete Format", "Fehler beim ermitteln der Checksumme", MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Sub
     Dim prc As Process = Nothing
-    Private Sub functAE()
+    Private Sub ReadStandardError()
         While (Not prc.StandardError.EndOfStream)
             Dim line As String = prc.StandardError.ReadLine
             errs.Append(line)
@@ -184,7 +184,7 @@ Public Class Form1
             End SyncLock
         End While
     End Sub
-    Private Sub functEE()
+    Private Sub ReadStandardOutput()
         While (Not prc.StandardOutput.EndOfStream)
             Dim line As String = prc.StandardOutput.ReadLine
             outs.Add(line)
@@ -253,10 +253,10 @@ Public Class Form1
         outs = New List(Of String)
         textBuffer = New Text.StringBuilder()
         prc = p
-        Dim aet As New Threading.Thread(AddressOf functAE)
-        aet.Start()
-        Dim eet As New Threading.Thread(AddressOf functEE)
-        eet.Start()
+        Dim errorReader As New Threading.Thread(AddressOf ReadStandardError)
+        errorReader.Start()
+        Dim outputReader As New Threading.Thread(AddressOf ReadStandardOutput)
+        outputReader.Start()
         While True
             SyncLock textLock
                 If textBuffer.Length > 0 Then
@@ -264,7 +264,7 @@ Public Class Form1
                 End If
                 textBuffer = New Text.StringBuilder
             End SyncLock
-            If (p.HasExited AndAlso Not aet.IsAlive AndAlso Not eet.IsAlive) Then
+            If (p.HasExited AndAlso Not errorReader.IsAlive AndAlso Not outputReader.IsAlive) Then
                 Exit While
             End If
             Threading.Thread.Sleep(200)
