@@ -7,10 +7,9 @@ Public Class Form1
         InitializeComponent()
         ' Fügen Sie Initialisierungen nach dem InitializeComponent()-Aufruf hinzu.
         Try
-            Dim di As DriveInfo
             ' Every ready drive is searched, so if several drives hold the setup file, the last
             ' one found wins.
-            For Each di In DriveInfo.GetDrives
+            For Each di As DriveInfo In DriveInfo.GetDrives
                 ' A drive whose root can't be listed is skipped, and the search goes on.
                 Try
                     If di.IsReady Then
@@ -28,29 +27,21 @@ Public Class Form1
             'nichts
         End Try
         Try
-            Dim datenverzeichnis As String
             ' Reads the 32-bit registry view. If the value is missing, the "" default is shown.
-            datenverzeichnis = CStr(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Zusi3", "DatenVerzeichnis", ""))
-            txtDaten.Text = datenverzeichnis
+            txtDaten.Text = CStr(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Zusi3", "DatenVerzeichnis", ""))
         Catch ex As Exception
             'nichts
         End Try
         Try
-            Dim wc As System.Net.WebClient = New Net.WebClient
+            Dim wc As New Net.WebClient
             Dim res As String = wc.DownloadString(My.Settings.Md5Url)
             Dim entries As String() = res.Split(New String() {"href="""}, StringSplitOptions.None)
             Dim files As New List(Of String)
-            Dim e As String
             ' Starts at 1 because entries(0) is the page text before the first link. Each link
             ' ends at the next quote.
             For i As Integer = 1 To entries.Length - 1
-                e = entries(i)
-                Dim tokens As String() = e.Split(""""c)
-                Dim link As String = tokens(0)
-                link = link
-                files.Add(link)
+                files.Add(entries(i).Split(""""c)(0))
             Next
-            files = files
             Dim nummern As New List(Of String)
             Dim nummern_numbers As New List(Of Integer)
             For Each f As String In files
@@ -118,8 +109,7 @@ Public Class Form1
         si.RedirectStandardError = True
         si.RedirectStandardOutput = True
         si.CreateNoWindow = True
-        Dim p As Process
-        p = System.Diagnostics.Process.Start(si)
+        Dim p As Process = Process.Start(si)
         ' Both buttons are disabled because DoEvents below can process a click on either, which
         ' would replace errs, outs, textBuffer and prc while the readers still use them.
         btnStick.Enabled = False
@@ -201,10 +191,10 @@ Public Class Form1
         ' local file path.
         If Uri.TryCreate(txtDatenMd5.Text, UriKind.Absolute, downloadUri) Then
             'Need to download chksumfile
-            chksumfile = System.IO.Path.GetTempFileName
+            chksumfile = Path.GetTempFileName
 
             Try
-                Dim wc As System.Net.WebClient = New Net.WebClient
+                Dim wc As New Net.WebClient
                 wc.DownloadFile(downloadUri, chksumfile)
                 Dim downloaded As String = chksumfile
                 ' If unzipping fails, the downloaded file is used as it is.
@@ -245,8 +235,7 @@ Public Class Form1
         si.RedirectStandardError = True
         si.RedirectStandardOutput = True
         si.CreateNoWindow = True
-        Dim p As Process
-        p = System.Diagnostics.Process.Start(si)
+        Dim p As Process = Process.Start(si)
         btnDaten.Enabled = False
         btnStick.Enabled = False
         errs = New Text.StringBuilder()
@@ -306,7 +295,7 @@ Public Class Form1
     ''' Accepts only an archive with exactly one entry and extracts it to a new temp file. Any
     ''' exception thrown here makes the caller keep the downloaded file unchanged.
     ''' </summary>
-    Private Function TryUnzip(filename As String)
+    Private Function TryUnzip(filename As String) As String
         Using zip As Ionic.Zip.ZipFile = New Ionic.Zip.ZipFile(filename)
             If zip.Count > 1 Then
                 Throw New IOException("Kann ZIP-Datei nicht zurdnen: Zu viele Einträge")
@@ -317,7 +306,7 @@ Public Class Form1
             Dim itr As IEnumerator(Of Ionic.Zip.ZipEntry) = zip.Entries.GetEnumerator
             itr.MoveNext()
             Dim entry As Ionic.Zip.ZipEntry = itr.Current
-            Dim newfilename As String = System.IO.Path.GetTempFileName()
+            Dim newfilename As String = Path.GetTempFileName()
             Dim outstream As FileStream = File.OpenWrite(newfilename)
             entry.Extract(outstream)
             outstream.Close()
