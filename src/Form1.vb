@@ -42,41 +42,40 @@ Public Class Form1
             For i As Integer = 1 To entries.Length - 1
                 files.Add(entries(i).Split(""""c)(0))
             Next
-            Dim nummern As New List(Of String)
-            Dim nummern_numbers As New List(Of Integer)
+            Dim md5Files As New List(Of String)
+            Dim md5Numbers As New List(Of Integer)
             For Each f As String In files
                 ' Only names containing ".md5" count as checksum lists.
                 If Not f.Contains(".md5") Then
                     Continue For
                 End If
-                Dim nr As New List(Of Char)
-                Dim ignore As Boolean = False
-                Dim chars As String = f.Split("."c)(0)
+                Dim digits As New List(Of Char)
+                Dim runEnded As Boolean = False
+                Dim baseName As String = f.Split("."c)(0)
 
                 ' Keeps only the last run of digits before the first dot. For "pruef_20160512.md5"
                 ' this gives 20160512. A name without digits, or with too many for an Integer,
                 ' makes Parse throw, and the outer Try then leaves txtDatenMd5 empty.
-                For Each c As Char In chars
+                For Each c As Char In baseName
                     If Char.IsNumber(c) Then
-                        If ignore Then
-                            nr.Clear()
+                        If runEnded Then
+                            digits.Clear()
                         End If
-                        ignore = False
-                        nr.Add(c)
+                        runEnded = False
+                        digits.Add(c)
                     Else
-                        ignore = True
+                        runEnded = True
                     End If
 
                 Next
-                Dim nr_i As Integer = Integer.Parse(nr.ToArray)
-                nummern_numbers.Add(nr_i)
-                nummern.Add(f)
+                md5Numbers.Add(Integer.Parse(digits.ToArray))
+                md5Files.Add(f)
             Next
-            Dim nummern_sorted As New List(Of Integer)(nummern_numbers)
-            nummern_sorted.Sort()
+            Dim sortedNumbers As New List(Of Integer)(md5Numbers)
+            sortedNumbers.Sort()
             ' IndexOf finds the first file holding the highest number, so on a tie the earlier
             ' link in the listing wins.
-            Dim md5Name As String = nummern(nummern_numbers.IndexOf(nummern_sorted(nummern_sorted.Count - 1)))
+            Dim md5Name As String = md5Files(md5Numbers.IndexOf(sortedNumbers(sortedNumbers.Count - 1)))
             txtDatenMd5.Text = My.Settings.Md5Url & md5Name
         Catch ex As Exception
             'nichts
